@@ -21,13 +21,13 @@ Module DMT
     Declare Function ResponseData Lib "DMT.dll" (ByVal comm_type As Short, ByVal conn_num As Short, ByRef station_addr As Short, ByRef func_code As Short, ByRef rxbuf As Byte) As Short
 
     'To get the last error received from serial port
-    Declare Function GetLastSerialErr Lib "DMT.dll" ()
+    Declare Function GetLastSerialErr Lib "DMT.dll" () As Integer
 
     'To reset the serial error variable
     Declare Function ResetSerialErr Lib "DMT.dll" ()
 
     'To get the last error received from socket
-    Declare Function GetLastSocketErr Lib "DMT.dll" ()
+    Declare Function GetLastSocketErr Lib "DMT.dll" () As Integer
 
     'To reset the socket error variable
     Declare Function ResetSocketErr Lib "DMT.dll" ()
