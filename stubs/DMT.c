@@ -24,7 +24,7 @@ static short open_conn(short n, short m, modbus_t *ctx)
 	return ctx && modbus_connect(ctx) == 0 ? 1 : fail(n);
 }
 
-short OpenModbusSerial(short n, short baud, short len, char parity, short stop, short m)
+short OpenModbusSerial(short n, int baud, short len, char parity, short stop, short m)
 {
 	char dev[24];
 	sprintf(dev, "/dev/ttyS%d", n - 1);
@@ -36,14 +36,14 @@ short OpenModbusTCPSocket(short n, unsigned ip)
 	return open_conn(n, 0, modbus_new_tcp(inet_ntoa((struct in_addr){ip}), 502));
 }
 
-void *CloseSerial(short n)
+void CloseSerial(short n)
 {
 	modbus_close(conn[n]);
 	modbus_free(conn[n]);
-	return conn[n] = NULL;
+	conn[n] = NULL;
 }
 
-void *CloseSocket(short n) { return CloseSerial(n); }
+void CloseSocket(short n) { CloseSerial(n); }
 
 short RequestData(short type, short n, short station, short func, unsigned char *tx, short len)
 {
@@ -88,5 +88,5 @@ short ResponseData(short type, short n, short *station, short *func, unsigned ch
 
 int GetLastSerialErr(void) { return err[0]; }
 int GetLastSocketErr(void) { return err[1]; }
-void *ResetSerialErr(void) { err[0] = 0; return NULL; }
-void *ResetSocketErr(void) { err[1] = 0; return NULL; }
+void ResetSerialErr(void) { err[0] = 0; }
+void ResetSocketErr(void) { err[1] = 0; }

@@ -16,12 +16,12 @@ Public Class ProgramTests
 
     <Fact>
     Sub SerialAsciiReadsRegisters()
-        Assert.Equal({"1 3 04 00 00 00 00"}, Run("serial 9 9600 7 E 1 1", "send 1 3 00 00 00 02", "close"))
+        Assert.Equal({"1 3 04 00 00 00 00"}, Run("serial 9 115200 7 E 1 1", "send 1 3 00 00 00 02", "close"))
     End Sub
 
     <Fact>
     Sub ErrorsArePrintedAndTheNextLineRuns()
-        Assert.Equal({"Arithmetic operation resulted in an overflow.", "serial error 2", "socket error 111"}, Run("serial 9 115200 8 N 1 2", "serial 2 9600 8 N 1 2", "tcp 1 127.0.0.2"))
+        Assert.Equal({"Arithmetic operation resulted in an overflow.", "serial error 2", "socket error 111"}, Run("tcp 99999 127.0.0.1", "serial 2 9600 8 N 1 2", "tcp 1 127.0.0.2"))
     End Sub
 
 End Class
