@@ -1,5 +1,5 @@
 /* Stand-in for DMT.dll, a Windows DLL not to be had here: the calls of src/DMT.vb on libmodbus. */
-#include <modbus.h>
+#include <modbus/modbus.h>
 #include <arpa/inet.h>
 #include <errno.h>
 #include <poll.h>
